@@ -20,7 +20,7 @@ private Sub OnDelete()
      Err.Clear()
      Err.Source = "SAFServer"
      Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", SAFLanguageEnum.WRRCode, SAFLanguageEnum.CMCode)
-     Err.Raise(&H80040264)
+     Err.Raise(&H80040264, Err.Source)
    End If
      
 End Sub

@@ -235,7 +235,7 @@ Public Class FRCompanyType
             ' changes made above, and the engine's Update is never called.
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.SAF_ATTR_OBJ_VALID) = False
-            mData.Attributes(ISAFObjectAttributeEnum.SAF_ATTR_OBJ_ERRORS) = mTmp
+            mErrorDescription = mTmp
             Return False
         End If
 

@@ -332,12 +332,12 @@ Public Class FRFormula
         s = SAFServFunctions.CheckUniqueFields(mData)
         Dim f As Boolean
         ' On a duplicate, the pending edit is cancelled, including the TS and flag changes
-        ' above. The record is kept locked, the message is stored on the data layer, and the
+        ' above. The record is kept locked, the message is kept for SAFAttr_ValidateMessage, and the
         ' method returns False without saving.
         If s <> "" Then
             Me.ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.SAFAttr_AllowUnlockRecord) = False
-            mData.Attributes(ISAFObjectAttributeEnum.SAFAttr_ValidateMessage) = s
+            mErrorDescription = s
             ISAFObject_Update = False
             Exit Function
         Else

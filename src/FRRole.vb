@@ -246,7 +246,7 @@ Public Class FRRole
         If UniqueFields <> "" Then
             CancelUpdate()
             mData.Attributes(SAFObjectAttributeEnumChanged) = False
-            mData.Attributes(SAFObjectAttributeEnumLastErrCode) = UniqueFields
+            mErrorDescription = UniqueFields
             Update = False
         Else
             ret = mData.Update()
