@@ -21,12 +21,7 @@ Namespace Mellaria.SAF.Host
         End Enum
 
         Private mConnect As SAFConnection
-        Private mParent As ISAFObject
         Private mFields As New SAFFields()
-        Private mQuery As String = ""
-        Private mFilter As String = ""
-        Private mOrder As String = ""
-        Private mTag As Object
         ' Binds the <?> of a link's query to the linking row's value.
         Private ReadOnly mLink As New SAFProperty()
         Private ReadOnly mAttributes As New Dictionary(Of ISAFObjectAttributeEnum, Object) From {{ErrorText, ""}}
@@ -72,7 +67,7 @@ Namespace Mellaria.SAF.Host
         ''' </summary>
         Private ReadOnly Property Table As String
             Get
-                Return Regex.Match(mQuery, "\bFROM\s+(\w+)", RegexOptions.IgnoreCase).Groups(1).Value
+                Return Regex.Match(Query, "\bFROM\s+(\w+)", RegexOptions.IgnoreCase).Groups(1).Value
             End Get
         End Property
 
@@ -88,10 +83,10 @@ Namespace Mellaria.SAF.Host
         ''' Reads the rows of the query, with the filter and order added, and stands on the first.
         ''' </summary>
         Private Function Load() As Boolean
-            Dim sql As String = mQuery
-            If mFilter <> "" Then sql &= " WHERE " & mFilter.Replace("<?>", "@p0")
-            If mOrder <> "" Then sql &= " ORDER BY " & mOrder
-            mRows = If(mFilter.Contains("<?>"), mConnect.Rows(sql, mLink.Value), mConnect.Rows(sql))
+            Dim sql As String = Query
+            If Filter <> "" Then sql &= " WHERE " & Filter.Replace("<?>", "@p0")
+            If Order <> "" Then sql &= " ORDER BY " & Order
+            mRows = mConnect.Rows(sql, mLink.Value)
             For Each loaded As Dictionary(Of String, Object) In mRows
                 For Each f As SAFField In Stored
                     Dim value As Object = Nothing
@@ -157,7 +152,7 @@ Namespace Mellaria.SAF.Host
             If Not mLinked.TryGetValue(field.Name, obj) Then
                 obj = mConnect.Server.CreateObject(field.LinkObject)
                 If obj IsNot Nothing Then
-                    obj.Parent = mParent
+                    obj.Parent = Parent
                     obj.LinkProperty.Name = field.LinkProperty.Name
                     obj.LinkProperty.Value = Me.Field(CStr(field.LinkProperty.Value))
                     obj.Filter = field.LinkQuery
@@ -205,7 +200,7 @@ Namespace Mellaria.SAF.Host
         ''' where Unique is True.
         ''' </summary>
         Private Function UpdateTableStruc() As Boolean
-            Dim indexes As SAFParams = If(mParent Is Nothing, Nothing, TryCast(mParent.Attributes(IndexDefinition), SAFParams))
+            Dim indexes As SAFParams = If(Parent Is Nothing, Nothing, TryCast(Parent.Attributes(IndexDefinition), SAFParams))
             Dim primary As String = If(indexes Is Nothing, Key, Convert.ToString(indexes.ParamsValue("Primary")))
             Dim columns As New HashSet(Of String)(mConnect.Rows("PRAGMA table_info(" & Table & ")").Select(Function(c) CStr(c("name"))), StringComparer.OrdinalIgnoreCase)
             Dim missing As List(Of String) = Stored.Where(Function(f) Not columns.Contains(f.Name)).Select(
@@ -300,7 +295,7 @@ Namespace Mellaria.SAF.Host
         ''' objects through their own Update.
         ''' </summary>
         Public Function Update() As Boolean Implements ISAFObject.Update
-            Dim owner As ISAFObject = If(mParent, Me)
+            Dim owner As ISAFObject = If(Parent, Me)
             Dim saved As Object = Nothing
             If mEdit IsNot Nothing Then
                 If Not owner.IsValid Then Return False
@@ -453,33 +448,9 @@ Namespace Mellaria.SAF.Host
             End Set
         End Property
 
-        Public Property Order As String Implements ISAFObject.Order
-            Get
-                Return mOrder
-            End Get
-            Set(ByVal value As String)
-                mOrder = value
-            End Set
-        End Property
-
-        Public Property Filter As String Implements ISAFObject.Filter
-            Get
-                Return mFilter
-            End Get
-            Set(ByVal value As String)
-                mFilter = value
-            End Set
-        End Property
-
-        Public Property Query As String Implements ISAFObject.Query
-            Get
-                Return mQuery
-            End Get
-            Set(ByVal value As String)
-                mQuery = value
-            End Set
-        End Property
-
+        Public Property Order As String = "" Implements ISAFObject.Order
+        Public Property Filter As String = "" Implements ISAFObject.Filter
+        Public Property Query As String = "" Implements ISAFObject.Query
         Public ReadOnly Property BOF As Boolean Implements ISAFObject.BOF
             Get
                 Return Not mIsNew AndAlso (mRows.Count = 0 OrElse mPos < 0)
@@ -516,14 +487,6 @@ Namespace Mellaria.SAF.Host
         End Property
 
         Public Property Tag As Object Implements ISAFObject.Tag
-            Get
-                Return mTag
-            End Get
-            Set(ByVal value As Object)
-                mTag = value
-            End Set
-        End Property
-
         Public Property SAFConnect As ISAFConnect Implements ISAFObject.SAFConnect
             Get
                 Return mConnect
@@ -534,14 +497,6 @@ Namespace Mellaria.SAF.Host
         End Property
 
         Public Property Parent As ISAFObject Implements ISAFObject.Parent
-            Get
-                Return mParent
-            End Get
-            Set(ByVal value As ISAFObject)
-                mParent = value
-            End Set
-        End Property
-
     End Class
 
 End Namespace
