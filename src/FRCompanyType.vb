@@ -236,6 +236,7 @@ Public Class FRCompanyType
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.SAF_ATTR_OBJ_VALID) = False
             mErrorDescription = mTmp
+            mData.Attributes(ISAFObjectAttributeEnum.SAF_ATTR_OBJ_ERRORS) = mTmp
             Return False
         End If
 

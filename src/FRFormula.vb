@@ -332,12 +332,13 @@ Public Class FRFormula
         s = SAFServFunctions.CheckUniqueFields(mData)
         Dim f As Boolean
         ' On a duplicate, the pending edit is cancelled, including the TS and flag changes
-        ' above. The record is kept locked, the message is kept for SAFAttr_ValidateMessage, and the
+        ' above. The record is kept locked, the message is stored on the data layer, and the
         ' method returns False without saving.
         If s <> "" Then
             Me.ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.SAFAttr_AllowUnlockRecord) = False
             mErrorDescription = s
+            mData.Attributes(ISAFObjectAttributeEnum.SAFAttr_ValidateMessage) = s
             ISAFObject_Update = False
             Exit Function
         Else

@@ -247,6 +247,7 @@ Public Class FRRole
             CancelUpdate()
             mData.Attributes(SAFObjectAttributeEnumChanged) = False
             mErrorDescription = UniqueFields
+            mData.Attributes(SAFObjectAttributeEnumLastErrCode) = UniqueFields
             Update = False
         Else
             ret = mData.Update()

@@ -407,11 +407,12 @@ Public Class FRTaxonomy : Implements SAFTypeLibNET.ISAFObject
 		m = ServFunctions.SAFServFunctions.CheckUniqueFields(mData)
 		If m <> "" Then
 			' On a uniqueness failure the pending edit is cancelled, the dirty flag is cleared,
-			' and the message is kept for sysErrorDescription. Nothing is written and False is
+			' and the message is stored on the inner data object. Nothing is written and False is
 			' returned.
 			ISAFObject_CancelUpdate()
 			mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sysIsDirty) = False
 			mErrorDescription = m
+			mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sysErrorDescription) = m
 			Return False
 		End If
 		ISAFObject_Update = mData.Update
