@@ -42,13 +42,14 @@ Namespace Mellaria.SAF.ServFunctions
         Public Function CheckUniqueFields(ByVal obj As ISAFObject) As String
             Dim indexes As SAFParams = TryCast(obj.Parent.Attributes(ISAFObjectAttributeEnum.ISAFObjectIndexes), SAFParams)
             If indexes Is Nothing Then Return ""
+            Dim table As ISAFObject = OpenTable(obj)
             For Each name As String In indexes.Keys
                 Dim index As SAFParams = indexes.Item(name)
                 If Not name.StartsWith("U_", StringComparison.OrdinalIgnoreCase) OrElse Not CBool(index.ParamsValue("Unique")) Then Continue For
                 Dim fields As List(Of String) = SAFData.IndexFields(index)
                 If fields.Any(Function(f) SAFData.IsEmpty(obj.Field(f))) Then Continue For
                 Dim values As List(Of String) = fields.Select(Function(f) Convert.ToString(obj.Field(f))).ToList()
-                Dim table As ISAFObject = OpenTable(obj)
+                table.FirstRec()
                 Do While Not table.EOF
                     If Convert.ToString(table.Field("ID")) <> Convert.ToString(obj.Field("ID")) AndAlso
                        fields.Select(Function(f) Convert.ToString(table.Field(f))).SequenceEqual(values) Then
