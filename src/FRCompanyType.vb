@@ -213,7 +213,7 @@ Public Class FRCompanyType
         Dim mTmp As String
 
         'Gestiona el valor del DXCODE
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = GetDXCode(mData, "") 'Ya genera el codigo automático del nuevo registro
         Else
             If CBool(mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False)) Then

@@ -345,7 +345,7 @@ Public Class FRDescription
 		' An empty DXCode gets a generated value before saving. Otherwise, when the global
 		' UpdateRegisterXML option is on, DXCode is overwritten with Code. Both steps run before
 		' mData.Update, so the unique DXCODE index checks the final value.
-		If CStr(mData.Field("DXCode")) = "" Then
+		If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
 			mData.Field("DXCode") = ServFunctions.SAFServFunctions.GetDXCode(mData, "")
 		ElseIf mSAFConnect.GetUserOption(SAFTypeLibNET.SAFUserOptionsEnum.SAF_UO_GLOBAL, "GDocument", "UpdateRegisterXML", 0, False) Then
 			mData.Field("DXCode") = mData.Field("Code")

@@ -312,7 +312,7 @@ Public Class FRFormula
 
         ' A blank DXCode gets a generated value. A filled one is overwritten from Code only
         ' when the global UpdateRegisterXML option is on; that option defaults to False.
-        If (CStr(mData.Field("DXCode")) = "") Then
+        If (IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "") Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData)
         Else
             If mSAFConnect.GetUserOption(SAFGetOptionLevel.SAFOptionLevel_Global, "GDocument", "UpdateRegisterXML", 0, False) Then

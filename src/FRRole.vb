@@ -225,7 +225,7 @@ Public Class FRRole
         ' DXCODE is filled before the uniqueness check because it carries a unique index. An empty
         ' value is generated, and an existing one is overwritten with Code only when the user
         ' option is on.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
         Else
             If mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then

@@ -390,7 +390,7 @@ Public Class FRTaxonomy : Implements SAFTypeLibNET.ISAFObject
         ' DXCODE is only generated when it is empty. Otherwise the user option UpdateRegisterXML
         ' overwrites it with Code. A freshly generated DXCode is never replaced by Code in the
         ' same save.
-        If mData.Field("DXCode") = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse mData.Field("DXCode") = "" Then
             mData.Field("DXCode") = ServFunctions.SAFServFunctions.GetDXCode(mData, "")
         ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
             mData.Field("DXCode") = mData.Field("Code")

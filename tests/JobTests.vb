@@ -108,7 +108,8 @@ Public Class JobTests
             For Each progId As String In {"FRCompanyType_NET.FRCompanyType", "FRFormula_NET.FRFormula", "FRRole_NET.FRRole", "FRTaxonomy_NET.FRTaxonomy", "FRDescription_NET.FRDescription"}
                 Dim obj As ISAFObject = Open(server, progId)
                 Dim before As Date = Now
-                Assert.True(Add(obj, "CODE", "X1", "SYS_FLAGS", &H105), progId)
+                ' A null DXCODE counts as empty and gets a generated code.
+                Assert.True(Add(obj, "CODE", "X1", "SYS_FLAGS", &H105, "DXCODE", DBNull.Value), progId)
                 Assert.Equal("1", CStr(obj.Field("DXCODE")))
                 Assert.Equal(5, CInt(obj.Field("SYS_FLAGS")))
                 Assert.InRange(CDate(obj.Field("TS")), before, Now)
