@@ -39,9 +39,6 @@ Public Class FPReportCustomRow
                 params.set_ParamsValue(New String() {"ID", "1"}, pID)
             End If
         End If
-        Dim exec As String
-        exec = name
-
         Execute = mData.Execute(name, params)
     End Function
 

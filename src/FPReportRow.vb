@@ -37,8 +37,6 @@ Private Overloads Function ISAFObject_Execute(ByVal name As String, Optional ByR
         End If
     End If
 
-    Dim func As String = name
-
     ' pID is passed as 0 because any ID now travels inside params.
     Return mData.Execute(name, params, 0)
 

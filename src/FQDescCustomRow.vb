@@ -31,8 +31,6 @@ Public Class FQDescCustomRow : Implements ISAFObject
                 Params.ParamsValue("ID", "1") = pID
             End If
         End If
-        Dim pDo As String
-        pDo = Name
         Return mData.Execute(Name, Params)
     End Function
 

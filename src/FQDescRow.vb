@@ -33,21 +33,15 @@ Imports Mellaria.SAF.ServFunctions.SAFServFunctions
     ''' </summary>
     Private Function mDo_Execute(name As String, Optional ByRef params As ISAFParams = Nothing, Optional pID As Integer = 0) As Object Implements ISAFObject.Execute
         ''MELLARIA Standard Execute code - Do not modify----
-        Dim SAFConnect As ISAFConnect
-        Dim objName As String
         If params Is Nothing Then
             params = mSAFConnect.Parent.newISAFParams
             ' A zero pID means no ID is written, so the params stay empty apart from what the
             ' engine adds.
             If pID <> 0 Then ParamsValue(params, {"ID", "1"}) = pID
         End If
-        objName = name
 
         ''MELLARIA Standard Execute code END - Do not modify----
         Return mData.Execute(name, params, 0)
-    End Function
-    Private Function mGet_ParamsValue() As Object
-        mGet_ParamsValue = ""
     End Function
 
     ''' <summary>

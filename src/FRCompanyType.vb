@@ -60,8 +60,6 @@ Public Class FRCompanyType
                 ParamsValue(params, "ID", "1") = pID
             End If
         End If
-        Select Case name
-        End Select
 
         ' The engine always receives 0 as its ID, since any ID is already in params.
         ISAFObject_Execute = mData.Execute(name, params, 0)

@@ -25,8 +25,6 @@ Public Class FRCompanyTypeRel
 
 
     Private Function ISAFObject_Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = Nothing) As Object Implements ISAFObject.Execute
-        Const F_NAME As String = "ISAFObject_Execute"
-
         'Check Parameters
         If params Is Nothing Then
             params = mSAFConnect.Parent.newISAFParams()
@@ -38,14 +36,11 @@ Public Class FRCompanyTypeRel
         End If
 
         'Call method
-        Dim method As String = name
         Return mData.Execute(name, params)
 
     End Function
 
     Private Sub InitFields()
-        Const F_NAME As String = "InitFields"
-
         Dim field As ISAFField
         Dim fields As ISAFFields = mData.Fields
 
@@ -176,17 +171,11 @@ Public Class FRCompanyTypeRel
 
     '---Methods
     Private Function ISAFObject_Init() As Boolean Implements ISAFObject.Init
-        Const F_NAME As String = "ISAFObject_Init"
-
-        Dim method As String = "Init"
-
         Return mData.Init
 
     End Function
 
     Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-
-        Dim method As String = "AddNew"
 
         Dim result As Boolean = mData.AddNew
 
@@ -196,10 +185,6 @@ Public Class FRCompanyTypeRel
 
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
 
-        Const F_NAME As String = "ISAFObject_Update"
-
-        Dim method As String = "Update"
-
         Dim result As Boolean = mData.Update
 
         Return result
@@ -207,102 +192,58 @@ Public Class FRCompanyTypeRel
     End Function
 
     Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate
-        Const F_NAME As String = "ISAFObject_CancelUpdate"
-
-        Dim method As String = "CancelUpdate"
-
         Return mData.CancelUpdate
 
     End Function
 
     Private Function ISAFObject_Delete() As Boolean Implements ISAFObject.Delete
-        Const F_NAME As String = "ISAFObject_Delete"
-
-        Dim method As String = "Delete"
-
         Return mData.Delete
 
     End Function
 
     Private Function ISAFObject_Move(ByVal off As Integer, Optional ByVal start As Object = Nothing) As Boolean Implements ISAFObject.Move
-        Const F_NAME As String = "ISAFObject_Move"
-
-        Dim method As String = "Move"
-
         Return mData.Move(off, start)
 
     End Function
 
     Private Function ISAFObject_FirstRec() As Boolean Implements ISAFObject.FirstRec
-        Const F_NAME As String = "ISAFObject_FirstRec"
-
-        Dim method As String = "FirstRec"
-
         Return mData.FirstRec
 
     End Function
 
     Private Function ISAFObject_LastRec() As Boolean Implements ISAFObject.LastRec
-        Const F_NAME As String = "ISAFObject_LastRec"
-
-        Dim method As String = "LastRec"
-
         Return mData.LastRec
 
     End Function
 
     Private Function ISAFObject_PrevRec() As Boolean Implements ISAFObject.PrevRec
-        Const F_NAME As String = "ISAFObject_PrevRec"
-
-        Dim method As String = "PrevRec"
-
         Return mData.PrevRec
 
     End Function
 
     Private Function ISAFObject_NextRec() As Boolean Implements ISAFObject.NextRec
-        Const F_NAME As String = "ISAFObject_NextRec"
-
-        Dim method As String = "NextRec"
-
         Return mData.NextRec
 
     End Function
 
     Private ReadOnly Property ISAFObject_Count() As Integer Implements ISAFObject.Count
         Get
-            Const F_NAME As String = "ISAFObject_Count"
-
-            Dim method As String = "get_Count"
-
             Return mData.Count
 
         End Get
     End Property
 
     Private Function ISAFObject_Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements ISAFObject.Requery
-        Const F_NAME As String = "ISAFObject_Requery"
-
-        Dim method As String = "Requery"
-
         Return mData.Requery(memberQuery, deep, localQuery)
 
     End Function
 
     Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.FIND_NEXT) As Boolean Implements ISAFObject.Find
-        Const F_NAME As String = "ISAFObject_Find"
-
-        Dim method As String = "Find"
-
         Return mData.Find(vFind, direction)
 
     End Function
 
     Private Function ISAFObject_ChangeStructure(ByVal newFields As ISAFFields) As Boolean Implements ISAFObject.ChangeStructure
-        Const F_NAME As String = "ISAFObject_ChangeStructure"
-
-        Dim method As String = "ChangeStructure"
-
         Return mData.ChangeStructure(newFields)
 
     End Function
@@ -310,18 +251,12 @@ Public Class FRCompanyTypeRel
     Private ReadOnly Property ISAFObject_LinkProperty() As ISAFProperty Implements ISAFObject.LinkProperty
         Get
 
-            Dim method As String = "get_LinkProperty"
-
             Return mData.LinkProperty
 
         End Get
     End Property
 
     Private Function ISAFObject_GetRows(Optional ByVal rows As Integer = -1, Optional ByVal start As Object = Nothing, Optional ByVal fields As Object = Nothing, Optional ByVal includeBookmarks As Boolean = True) As Object Implements ISAFObject.GetRows
-        Const F_NAME As String = "ISAFObject_GetRows"
-
-        Dim method As String = "GetRows"
-
         Return mData.GetRows(rows, start, fields, includeBookmarks)
 
     End Function
@@ -330,28 +265,16 @@ Public Class FRCompanyTypeRel
     '---Fields
     Private ReadOnly Property ISAFObject_Fields() As ISAFFields Implements ISAFObject.Fields
         Get
-            Const F_NAME As String = "ISAFObject_Fields"
-
-            Dim method As String = "get_Fields"
-
             Return mData.Fields
         End Get
     End Property
 
     Private Property ISAFObject_Field(ByVal pIndex As String) As Object Implements ISAFObject.Field
         Get
-            Const F_NAME As String = "ISAFObject_Field_Get"
-
-            Dim method As String = "get_Field"
-
             Return mData.Field(pIndex)
 
         End Get
         Set(ByVal value As Object)
-
-            Const F_NAME As String = "ISAFObject_Field_Let"
-
-            Dim method As String = "Field_Set"
 
             ' A non-string reference is stored whole. Only scalar and string values may address a
             ' field of a linked record.
@@ -381,10 +304,6 @@ Public Class FRCompanyTypeRel
 
     Private Property ISAFObject_Order() As String Implements ISAFObject.Order
         Get
-            Const F_NAME As String = "ISAFObject_Order_Get"
-
-
-            Dim method As String = "get_Order"
 
             Dim result As String = mData.Order
 
@@ -392,10 +311,6 @@ Public Class FRCompanyTypeRel
 
         End Get
         Set(ByVal value As String)
-            Const F_NAME As String = "ISAFObject_Order_Set"
-
-            Dim method As String = "set_Order"
-
             mData.Order = value
 
         End Set
@@ -404,20 +319,12 @@ Public Class FRCompanyTypeRel
 
     Private Property ISAFObject_Filter() As String Implements ISAFObject.Filter
         Get
-            Const F_NAME As String = "ISAFObject_Filter_Get"
-
-            Dim method As String = "get_Filter"
-
             Dim result As String = mData.Filter
 
             Return result
 
         End Get
         Set(ByVal value As String)
-
-            Const F_NAME As String = "ISAFObject_Filter_Set"
-
-            Dim method As String = "set_Filter"
 
             mData.Filter = value
 
@@ -427,18 +334,10 @@ Public Class FRCompanyTypeRel
 
     Private Property ISAFObject_Query() As String Implements ISAFObject.Query
         Get
-            Const F_NAME As String = "ISAFObject_Query_Get"
-
-            Dim method As String = "get_Query"
-
             Return mData.Query
 
         End Get
         Set(ByVal value As String)
-            Const F_NAME As String = "ISAFObject_Query_Set"
-
-            Dim method As String = "set_Query"
-
             mData.Query = value
         End Set
     End Property
@@ -446,10 +345,6 @@ Public Class FRCompanyTypeRel
 
     Private ReadOnly Property ISAFObject_BOF() As Boolean Implements ISAFObject.BOF
         Get
-            Const F_NAME As String = "ISAFObject_BOF"
-
-            Dim method As String = "get_BOF"
-
             Return mData.BOF
 
         End Get
@@ -457,10 +352,6 @@ Public Class FRCompanyTypeRel
 
     Private ReadOnly Property ISAFObject_EOF() As Boolean Implements ISAFObject.EOF
         Get
-            Const F_NAME As String = "ISAFObject_EOF"
-
-            Dim method As String = "get_EOF"
-
             Return mData.EOF
 
         End Get
@@ -468,10 +359,6 @@ Public Class FRCompanyTypeRel
 
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
-            Const F_NAME As String = "ISAFObject_IsValid"
-
-            Dim method As String = "get_IsValid"
-
             Dim retVal As Boolean = mData.IsValid
 
             ' The failure text is copied locally so that Attributes(OBJECT_LAST_ERROR_MESSAGE) on
@@ -491,18 +378,10 @@ Public Class FRCompanyTypeRel
 
     Private Property ISAFObject_Bookmark() As Object Implements ISAFObject.Bookmark
         Get
-            Const F_NAME As String = "ISAFObject_Bookmark_Get"
-
-            Dim method As String = "get_Bookmark"
-
             Return mData.Bookmark
 
         End Get
         Set(ByVal value As Object)
-            Const F_NAME As String = "ISAFObject_Bookmark_Set"
-
-            Dim method As String = "set_Bookmark"
-
             mData.Bookmark = value
         End Set
     End Property
@@ -511,10 +390,6 @@ Public Class FRCompanyTypeRel
     '---ISAFAttributes
     Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
-            Const F_NAME As String = "ISAFObject_Attributes_Get"
-
-            Dim method As String = "get_Attributes"
-
             ' These attributes are answered here. Every other index is passed through to mData.
             Select Case index
                 Case ISAFObjectAttributeEnum.OBJECT_CLUSTERED_INDEX
@@ -549,10 +424,6 @@ Public Class FRCompanyTypeRel
 
         End Get
         Set(ByVal value As Object)
-            Const F_NAME As String = "ISAFObject_Attributes_Set"
-
-            Dim method As String = "set_Attributes"
-
             If IsReference(value) AndAlso TypeOf value IsNot String Then
                 mData.Attributes(index) = value
             Else
@@ -565,17 +436,9 @@ Public Class FRCompanyTypeRel
 
     Private Property ISAFObject_Tag() As Object Implements ISAFObject.Tag
         Get
-            Const F_NAME As String = "ISAFObject_Tag_Get"
-
-            Dim method As String = "get_Tag"
-
             Return mData.Tag
         End Get
         Set(ByVal value As Object)
-            Const F_NAME As String = "ISAFObject_Tag_Set"
-
-            Dim method As String = "set_Tag"
-
             mData.Tag = value
 
         End Set
@@ -611,17 +474,9 @@ Public Class FRCompanyTypeRel
 
     Private Property ISAFObject_Parent() As ISAFObject Implements ISAFObject.Parent
         Get
-            Const F_NAME As String = "ISAFParent_Parent_Get"
-
-            Dim method As String = "ISAFParent_Get"
-
             Return mParent
         End Get
         Set(ByVal value As ISAFObject)
-            Const F_NAME As String = "ISAFParent_Parent_Let"
-
-            Dim method As String = "ISAFParent_Parent_Set"
-
             mParent = value
         End Set
     End Property

@@ -77,7 +77,6 @@ Public Class FRRole
                 SAFServFunctions.ParamsValue(params, "ID", "1") = pID
             End If
         End If
-        Dim fName As String = name
         Return mData.Execute(name, params, 0)
     End Function
 

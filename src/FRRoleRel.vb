@@ -21,8 +21,6 @@ Implements ISAFObject
             params = mSAFConnect.Parent.newISAFParams
             If pID Then ParamsValue(params, "ID", "1") = pID
         End If
-Select Case name
-End Select
         Execute = mData.Execute(name, params)
     End Function
 

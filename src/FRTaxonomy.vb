@@ -46,8 +46,6 @@ Public Class FRTaxonomy : Implements SAFTypeLibNET.ISAFObject
 		End Property
 
 	Private Function ISAFObject_Execute(ByVal name As String, Optional ByRef params As SAFParamsTypeLib.ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements SAFTypeLibNET.ISAFObject.Execute
-		Dim mth As String
-
 		' Params is ByRef, so a caller that passed nothing gets back the created set. The record
 		' ID is only added when pID is nonzero.
 		If params Is Nothing Then
@@ -56,7 +54,6 @@ Public Class FRTaxonomy : Implements SAFTypeLibNET.ISAFObject
 				ServFunctions.SAFServFunctions.ParamsValue(params, "ID", "1") = pID
 			End If
 		End If
-		mth = name
 		' pID is already inside params when it was used, so the inner call always receives 0.
 		ISAFObject_Execute = mData.Execute(name, params, 0)
 
