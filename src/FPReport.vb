@@ -87,12 +87,9 @@ Private Function ISAFObject_Execute(ByVal name As String, Optional ByRef Params 
       End If
    End If
 	
-   Dim s As String
-	
-      s = name
     ' Option Compare Text makes these matches case-insensitive, so "afterupdate" also reaches
     ' AfterUpdate.
-    Select Case s
+    Select Case name
         Case CStr("AfterUpdate")
             ISAFObject_Execute = AfterUpdate(Params)
         Case CStr("UpdateTableStruc")
@@ -259,20 +256,14 @@ Private Function ISAFObject_Init() As Boolean Implements ISAFObject.Init
 End Function
 
 Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-	Dim vResult As Boolean
-	
-	vResult = mData.AddNew()
-	ISAFObject_AddNew = vResult
+	ISAFObject_AddNew = mData.AddNew()
 End Function
 
 Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
-	Dim vResult As Boolean
-	
 	' Runs before the record is saved, so an error raised here stops the save.
 	OnUpdate()
 	
-	vResult = mData.Update()
-   ISAFObject_Update = vResult
+   ISAFObject_Update = mData.Update()
 	
 End Function
 

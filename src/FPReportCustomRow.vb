@@ -695,16 +695,12 @@ Public Class FPReportCustomRow
     End Function
 
     Private Function AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim i As Boolean
-        i = mData.AddNew
-        AddNew = i
+        AddNew = mData.AddNew
     End Function
 
 
     Private Function Update() As Boolean Implements ISAFObject.Update
-        Dim i As Boolean
-        i = mData.Update
-        Update = i
+        Update = mData.Update
     End Function
 
     Private Function CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate

@@ -384,15 +384,11 @@ Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.Canc
 End Function
 
 Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-    Dim bResult As Boolean
-    bResult = mData.AddNew
-    Return bResult
+    Return mData.AddNew
 End Function
 
 Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
-    Dim bResult As Boolean
-    bResult = mData.Update
-    Return bResult
+    Return mData.Update
 End Function
 
 

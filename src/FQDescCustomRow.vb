@@ -873,13 +873,11 @@ Public Class FQDescCustomRow : Implements ISAFObject
     End Function
 
     Private Function SAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim pRes As Boolean = mData.AddNew
-        Return pRes
+        Return mData.AddNew
     End Function
 
     Private Function SAFObject_Update() As Boolean Implements ISAFObject.Update
-        Dim pRes As Boolean = mData.Update
-        Return pRes
+        Return mData.Update
     End Function
 
     Private Function SAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate

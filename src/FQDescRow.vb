@@ -655,15 +655,11 @@ Imports Mellaria.SAF.ServFunctions.SAFServFunctions
     End Function
 
     Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim lRV As Boolean
-        lRV = mData.AddNew()
-        Return lRV
+        Return mData.AddNew()
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
-        Dim lRV As Boolean
-        lRV = mData.Update()
-        Return lRV
+        Return mData.Update()
     End Function
 
     Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate

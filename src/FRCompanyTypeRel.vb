@@ -177,17 +177,13 @@ Public Class FRCompanyTypeRel
 
     Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
 
-        Dim result As Boolean = mData.AddNew
-
-        Return result
+        Return mData.AddNew
 
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
 
-        Dim result As Boolean = mData.Update
-
-        Return result
+        Return mData.Update
 
     End Function
 
@@ -305,9 +301,7 @@ Public Class FRCompanyTypeRel
     Private Property ISAFObject_Order() As String Implements ISAFObject.Order
         Get
 
-            Dim result As String = mData.Order
-
-            Return result
+            Return mData.Order
 
         End Get
         Set(ByVal value As String)
@@ -319,9 +313,7 @@ Public Class FRCompanyTypeRel
 
     Private Property ISAFObject_Filter() As String Implements ISAFObject.Filter
         Get
-            Dim result As String = mData.Filter
-
-            Return result
+            Return mData.Filter
 
         End Get
         Set(ByVal value As String)

@@ -50,11 +50,8 @@ Public Class FRDescription
 				Return False
 			End If
 
-			Dim lRet As Boolean
-
 			'Do not modify this line!!!
-			lRet = True
-			Return lRet
+			Return True
 
 		End Get
 	End Property

@@ -72,7 +72,6 @@ Public Class FRDescriptionCol
     Private Sub InitFields()
         Dim mFields As ISAFFields
         Dim objNew As ISAFField
-        Dim objFieldField As ISAFField
 
         mFields = mData.Fields
         ' The field list is cleared first, so rebuilding the structure never leaves duplicate
@@ -80,179 +79,160 @@ Public Class FRDescriptionCol
         mFields.Clear()
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "ID"
-        objFieldField.FType = SAFDataType.SAFINTEGER
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFPRIMARYKEY) = True
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFREADONLY) = True
+        objNew.Name = "ID"
+        objNew.FType = SAFDataType.SAFINTEGER
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFPRIMARYKEY) = True
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFREADONLY) = True
         ' ID is the read-only primary key with a sequential index. Callers cannot set it.
-        objFieldField.IndexType = IndexTypeEnum.SAFSEQIDX
+        objNew.IndexType = IndexTypeEnum.SAFSEQIDX
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "SYS_FLAGS"
-        objFieldField.FType = SAFDataType.SAFLONG
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFREADONLY) = True
+        objNew.Name = "SYS_FLAGS"
+        objNew.FType = SAFDataType.SAFLONG
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFREADONLY) = True
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "VALIDTO"
-        objFieldField.FType = SAFDataType.SAFINTEGER
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFVISIBLE) = True
+        objNew.Name = "VALIDTO"
+        objNew.FType = SAFDataType.SAFINTEGER
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFVISIBLE) = True
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "VALIDFROM"
-        objFieldField.FType = SAFDataType.SAFINTEGER
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFVISIBLE) = True
+        objNew.Name = "VALIDFROM"
+        objNew.FType = SAFDataType.SAFINTEGER
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFVISIBLE) = True
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "SORTNO"
-        objFieldField.FType = SAFDataType.SAFINTEGER
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFVISIBLE) = True
+        objNew.Name = "SORTNO"
+        objNew.FType = SAFDataType.SAFINTEGER
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFVISIBLE) = True
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "SAFINDEX"
-        objFieldField.FType = SAFDataType.SAFSTRING
+        objNew.Name = "SAFINDEX"
+        objNew.FType = SAFDataType.SAFSTRING
         ' SAFINDEX and EMPTYMODE hold up to 127 characters and may be null.
-        objFieldField.Size = 127
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFNULLABLE) = True
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFVISIBLE) = True
+        objNew.Size = 127
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFNULLABLE) = True
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFVISIBLE) = True
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "PREVSORTNO"
-        objFieldField.FType = SAFDataType.SAFINTEGER
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFVISIBLE) = True
+        objNew.Name = "PREVSORTNO"
+        objNew.FType = SAFDataType.SAFINTEGER
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFVISIBLE) = True
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "INCLUDE"
-        objFieldField.FType = SAFDataType.SAFBOOLEAN
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFVISIBLE) = True
+        objNew.Name = "INCLUDE"
+        objNew.FType = SAFDataType.SAFBOOLEAN
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFVISIBLE) = True
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "EMPTYMODE"
-        objFieldField.FType = SAFDataType.SAFSTRING
-        objFieldField.Size = 127
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFNULLABLE) = True
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFVISIBLE) = True
+        objNew.Name = "EMPTYMODE"
+        objNew.FType = SAFDataType.SAFSTRING
+        objNew.Size = 127
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFNULLABLE) = True
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFVISIBLE) = True
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
         ' The five ID* foreign keys are read-only, hidden and singly indexed. Their names must
         ' match the Value of the link properties below and the index list in Attributes.
-        objFieldField.Name = "IDFRDESCRIPTION"
-        objFieldField.FType = SAFDataType.SAFINTEGER
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFREADONLY) = True
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFINVISIBLE) = True
-        objFieldField.IndexType = IndexTypeEnum.SAFSIMPLEIDX
+        objNew.Name = "IDFRDESCRIPTION"
+        objNew.FType = SAFDataType.SAFINTEGER
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFREADONLY) = True
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFINVISIBLE) = True
+        objNew.IndexType = IndexTypeEnum.SAFSIMPLEIDX
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "IDFRTAXONOMYPERIOD"
-        objFieldField.FType = SAFDataType.SAFINTEGER
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFREADONLY) = True
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFINVISIBLE) = True
-        objFieldField.IndexType = IndexTypeEnum.SAFSIMPLEIDX
+        objNew.Name = "IDFRTAXONOMYPERIOD"
+        objNew.FType = SAFDataType.SAFINTEGER
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFREADONLY) = True
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFINVISIBLE) = True
+        objNew.IndexType = IndexTypeEnum.SAFSIMPLEIDX
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "IDFRTAXONOMY"
-        objFieldField.FType = SAFDataType.SAFINTEGER
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFREADONLY) = True
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFINVISIBLE) = True
-        objFieldField.IndexType = IndexTypeEnum.SAFSIMPLEIDX
+        objNew.Name = "IDFRTAXONOMY"
+        objNew.FType = SAFDataType.SAFINTEGER
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFREADONLY) = True
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFINVISIBLE) = True
+        objNew.IndexType = IndexTypeEnum.SAFSIMPLEIDX
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "IDDIMENSION"
-        objFieldField.FType = SAFDataType.SAFINTEGER
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFREADONLY) = True
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFINVISIBLE) = True
-        objFieldField.IndexType = IndexTypeEnum.SAFSIMPLEIDX
+        objNew.Name = "IDDIMENSION"
+        objNew.FType = SAFDataType.SAFINTEGER
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFREADONLY) = True
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFINVISIBLE) = True
+        objNew.IndexType = IndexTypeEnum.SAFSIMPLEIDX
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "IDHYPERCUBE"
-        objFieldField.FType = SAFDataType.SAFINTEGER
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFREADONLY) = True
-        objFieldField.Attributes(ISAFFieldAttributeEnum.SAFINVISIBLE) = True
-        objFieldField.IndexType = IndexTypeEnum.SAFSIMPLEIDX
+        objNew.Name = "IDHYPERCUBE"
+        objNew.FType = SAFDataType.SAFINTEGER
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFREADONLY) = True
+        objNew.Attributes(ISAFFieldAttributeEnum.SAFINVISIBLE) = True
+        objNew.IndexType = IndexTypeEnum.SAFSIMPLEIDX
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "FRDESCRIPTION"
-        objFieldField.FType = SAFDataType.SAFOBJECT
+        objNew.Name = "FRDESCRIPTION"
+        objNew.FType = SAFDataType.SAFOBJECT
         ' Each object field resolves its parent through LinkQuery "ID=<?>". The placeholder is
         ' filled from the field named in LinkProperty.Value, here IDFRDESCRIPTION, and matched
         ' against the linked object's ID.
-        objFieldField.LinkObject = "FRDESCRIPTION"
-        objFieldField.LinkAttributes = LinkAttributeEnum.SAFLINKPARENT
-        objFieldField.LinkQuery = "ID=<?>"
-        objFieldField.LinkProperty.Name = "ID"
-        objFieldField.LinkProperty.Value = "IDFRDESCRIPTION"
+        objNew.LinkObject = "FRDESCRIPTION"
+        objNew.LinkAttributes = LinkAttributeEnum.SAFLINKPARENT
+        objNew.LinkQuery = "ID=<?>"
+        objNew.LinkProperty.Name = "ID"
+        objNew.LinkProperty.Value = "IDFRDESCRIPTION"
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "FRTAXONOMYPERIOD"
-        objFieldField.FType = SAFDataType.SAFOBJECT
-        objFieldField.LinkObject = "FRTAXONOMYPERIOD"
-        objFieldField.LinkAttributes = LinkAttributeEnum.SAFLINKPARENT
-        objFieldField.LinkQuery = "ID=<?>"
-        objFieldField.LinkProperty.Name = "ID"
-        objFieldField.LinkProperty.Value = "IDFRTAXONOMYPERIOD"
+        objNew.Name = "FRTAXONOMYPERIOD"
+        objNew.FType = SAFDataType.SAFOBJECT
+        objNew.LinkObject = "FRTAXONOMYPERIOD"
+        objNew.LinkAttributes = LinkAttributeEnum.SAFLINKPARENT
+        objNew.LinkQuery = "ID=<?>"
+        objNew.LinkProperty.Name = "ID"
+        objNew.LinkProperty.Value = "IDFRTAXONOMYPERIOD"
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "FRTAXONOMY"
-        objFieldField.FType = SAFDataType.SAFOBJECT
-        objFieldField.LinkObject = "FRTAXONOMY"
-        objFieldField.LinkAttributes = LinkAttributeEnum.SAFLINKPARENT
-        objFieldField.LinkQuery = "ID=<?>"
-        objFieldField.LinkProperty.Name = "ID"
-        objFieldField.LinkProperty.Value = "IDFRTAXONOMY"
+        objNew.Name = "FRTAXONOMY"
+        objNew.FType = SAFDataType.SAFOBJECT
+        objNew.LinkObject = "FRTAXONOMY"
+        objNew.LinkAttributes = LinkAttributeEnum.SAFLINKPARENT
+        objNew.LinkQuery = "ID=<?>"
+        objNew.LinkProperty.Name = "ID"
+        objNew.LinkProperty.Value = "IDFRTAXONOMY"
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "DIMENSION"
-        objFieldField.FType = SAFDataType.SAFOBJECT
-        objFieldField.LinkObject = "FRTAXONOMY"
-        objFieldField.LinkAttributes = LinkAttributeEnum.SAFLINKPARENT
-        objFieldField.LinkQuery = "ID=<?>"
-        objFieldField.LinkProperty.Name = "ID"
-        objFieldField.LinkProperty.Value = "IDDIMENSION"
+        objNew.Name = "DIMENSION"
+        objNew.FType = SAFDataType.SAFOBJECT
+        objNew.LinkObject = "FRTAXONOMY"
+        objNew.LinkAttributes = LinkAttributeEnum.SAFLINKPARENT
+        objNew.LinkQuery = "ID=<?>"
+        objNew.LinkProperty.Name = "ID"
+        objNew.LinkProperty.Value = "IDDIMENSION"
         mFields.Add(objNew)
 
         objNew = mFields.newField
-        objFieldField = objNew
-        objFieldField.Name = "HYPERCUBE"
-        objFieldField.FType = SAFDataType.SAFOBJECT
-        objFieldField.LinkObject = "FRTAXONOMY"
-        objFieldField.LinkAttributes = LinkAttributeEnum.SAFLINKPARENT
-        objFieldField.LinkQuery = "ID=<?>"
-        objFieldField.LinkProperty.Name = "ID"
-        objFieldField.LinkProperty.Value = "IDHYPERCUBE"
+        objNew.Name = "HYPERCUBE"
+        objNew.FType = SAFDataType.SAFOBJECT
+        objNew.LinkObject = "FRTAXONOMY"
+        objNew.LinkAttributes = LinkAttributeEnum.SAFLINKPARENT
+        objNew.LinkQuery = "ID=<?>"
+        objNew.LinkProperty.Name = "ID"
+        objNew.LinkProperty.Value = "IDHYPERCUBE"
         mFields.Add(objNew)
 
         ' The base query reads the whole table. Order and Filter are applied by the data layer on
@@ -413,7 +393,6 @@ Public Class FRDescriptionCol
             If mData.EOF Then
                 Exit Property
             End If
-            IsValid = IsValid
         End Get
     End Property
 

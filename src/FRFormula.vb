@@ -45,9 +45,7 @@ Public Class FRFormula
                 Return False
             End If
 
-            Dim f As Boolean
-            f = True
-            IsValid = f
+            IsValid = True
 
         End Get
     End Property
@@ -303,9 +301,7 @@ Public Class FRFormula
     End Function
 
     Private Function ISAFObject_AddNew() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.AddNew
-        Dim f As Boolean
-        f = mData.AddNew
-        ISAFObject_AddNew = f
+        ISAFObject_AddNew = mData.AddNew
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Update
@@ -330,7 +326,6 @@ Public Class FRFormula
         ' This runs after DXCode is filled in, so the uniqueness check sees the value that
         ' will be saved.
         s = SAFServFunctions.CheckUniqueFields(mData)
-        Dim f As Boolean
         ' On a duplicate, the pending edit is cancelled, including the TS and flag changes
         ' above. The record is kept locked, the message is stored on the data layer, and the
         ' method returns False without saving.
@@ -342,8 +337,7 @@ Public Class FRFormula
             ISAFObject_Update = False
             Exit Function
         Else
-            f = mData.Update()
-            ISAFObject_Update = f
+            ISAFObject_Update = mData.Update()
         End If
 
     End Function

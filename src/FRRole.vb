@@ -211,15 +211,13 @@ Public Class FRRole
     End Function
 
     Private Function AddNew() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.AddNew
-        Dim ret As Boolean = mData.AddNew()
-        Return ret
+        Return mData.AddNew()
     End Function
 
     ''' <summary>
     ''' Save order: fill DXCODE, stamp TS, clear bit 256, check unique indexes, then write.
     ''' </summary>
     Private Function Update() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Update
-        Dim ret As Boolean
         Dim UniqueFields As String
         ' DXCODE is filled before the uniqueness check because it carries a unique index. An empty
         ' value is generated, and an existing one is overwritten with Code only when the user
@@ -249,8 +247,7 @@ Public Class FRRole
             mData.Attributes(SAFObjectAttributeEnumLastErrCode) = UniqueFields
             Update = False
         Else
-            ret = mData.Update()
-            Update = ret
+            Update = mData.Update()
         End If
     End Function
 

@@ -131,15 +131,11 @@ Implements ISAFObject
     End Function
 
     Private Function AddNew() As Boolean Implements ISAFObject.AddNew
-Dim r As Boolean
-        r = mData.AddNew()
-AddNew = r
+        AddNew = mData.AddNew()
     End Function
 
     Private Function Update() As Boolean Implements ISAFObject.Update
-Dim r As Boolean
-        r = mData.Update()
-Update = r
+        Update = mData.Update()
     End Function
 
     Private Function CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate

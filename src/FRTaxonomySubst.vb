@@ -185,15 +185,11 @@ Private Function ISAFObject_Init() As Boolean Implements SAFLib.ISAFObject.Init
 End Function
 
 Private Function ISAFObject_AddNew() As Boolean Implements SAFLib.ISAFObject.AddNew
-    Dim retVal As Boolean
-    retVal = mData.AddNew()
-    Return retVal
+    Return mData.AddNew()
 End Function
 
 Private Function ISAFObject_Update() As Boolean Implements SAFLib.ISAFObject.Update
-    Dim retVal As Boolean
-    retVal = mData.Update
-    Return retVal
+    Return mData.Update
 End Function
 
 Private Function ISAFObject_CancelUpdate() As Boolean Implements SAFLib.ISAFObject.CancelUpdate
