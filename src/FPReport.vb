@@ -90,9 +90,9 @@ Private Function ISAFObject_Execute(ByVal name As String, Optional ByRef Params 
     ' Option Compare Text makes these matches case-insensitive, so "afterupdate" also reaches
     ' AfterUpdate.
     Select Case name
-        Case CStr("AfterUpdate")
+        Case "AfterUpdate"
             ISAFObject_Execute = AfterUpdate(Params)
-        Case CStr("UpdateTableStruc")
+        Case "UpdateTableStruc"
 			ISAFObject_Execute = UpdateTableStruc(Params)
         Case Else
             ' Every other action goes to the default implementation unchanged.

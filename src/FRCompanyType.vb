@@ -214,7 +214,7 @@ Public Class FRCompanyType
         If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = GetDXCode(mData, "") 'Ya genera el codigo automático del nuevo registro
         Else
-            If CBool(mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False)) Then
+            If mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
                 mData.Field("DXCode") = mData.Field("Code")
             End If
         End If
@@ -320,7 +320,7 @@ Public Class FRCompanyType
                 If InStr(1, pIndex, ".") > 0 Then
                     mData.let_Attributes(ISAFObjectAttributeEnum.SAF_ATTR_OBJ_FORCESETMEMBER, True)
                     Dim mPos As Integer = InStr(1, pIndex, ".")
-                    Dim mObj As ISAFObject = CType(mData.Field(Left(pIndex, mPos - 1)), ISAFObject)
+                    Dim mObj As ISAFObject = mData.Field(Left(pIndex, mPos - 1))
                     mObj.Field(Mid(pIndex, (mPos + 1))) = Value
                 Else
                     mData.let_Field(pIndex, Value)

@@ -285,7 +285,7 @@ Public Class FRCompanyTypeRel
                     ' Propagation is switched on before the linked object's field is written. It
                     ' is never switched back off here.
                     mData.Attributes(ISAFObjectAttributeEnum.OBJECT_PROPAGATE) = True
-                    Dim fObject As ISAFObject = CType(mData.Field(Left(pIndex, pos - 1)), ISAFObject)
+                    Dim fObject As ISAFObject = mData.Field(Left(pIndex, pos - 1))
                     fObject.Field(Mid(pIndex, pos + 1)) = value
                 Else
                     mData.Field(pIndex) = value

@@ -279,11 +279,11 @@ Public Class FRDescriptionPeriod
 			If IsReference(Value) AndAlso Not TypeOf Value Is String Then
 				mData.Field(pIndex) = Value
 			ElseIf InStr(1, pIndex, ".") > 0 Then
-				Call mData.let_Attributes(CType(7, ISAFObjectAttributeEnum), True)
+				Call mData.let_Attributes(7, True)
 				Dim vStart As Integer = InStr(1, pIndex, ".")
 				' Only the first dot splits the name, so the remainder may itself be dotted and is
 				' resolved by the linked object.
-				Dim pObject As ISAFObject = CType(mData.Field(Left(pIndex, vStart - 1)), ISAFObject)
+				Dim pObject As ISAFObject = mData.Field(Left(pIndex, vStart - 1))
 				pObject.Field(Mid(pIndex, vStart + 1)) = Value
 			Else
 				Call mData.let_Field(pIndex, Value)
