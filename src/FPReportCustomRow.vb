@@ -845,8 +845,8 @@ Public Class FPReportCustomRow
     End Property
 
     ''' <summary>
-    ''' Reading this property has a side effect. When mData is invalid, its attribute 37 is
-    ''' copied into mErrorDescription, which the Attributes getter returns for
+    ''' Reading this property has a side effect. When mData is invalid, its SAFErrorDescription
+    ''' attribute is copied into mErrorDescription, which the Attributes getter returns for
     ''' SAFErrorDescription. A later successful check leaves the old text in place.
     ''' </summary>
     Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
@@ -854,7 +854,7 @@ Public Class FPReportCustomRow
             Dim lisData As Boolean
             lisData = mData.IsValid
             If Not lisData Then
-                mErrorDescription = mData.Attributes(37)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
                 IsValid = False
                 Exit Property
             End If

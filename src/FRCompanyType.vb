@@ -214,7 +214,7 @@ Public Class FRCompanyType
         If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = GetDXCode(mData, "") 'Ya genera el codigo automático del nuevo registro
         Else
-            If mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
+            If mSAFConnect.GetUserOption(SAFUserOptionsEnum.SAF_UO_GLOBAL, "GDocument", "UpdateRegisterXML", 0, False) Then
                 mData.Field("DXCode") = mData.Field("Code")
             End If
         End If

@@ -225,7 +225,7 @@ Public Class FRRole
         If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
         Else
-            If mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
+            If mSAFConnect.GetUserOption(SAFUserOptionsEnum.SAF_UO_GLOBAL, "GDocument", "UpdateRegisterXML", 0, False) Then
                 mData.Field("DXCode") = mData.Field("Code")
             End If
         End If
@@ -233,9 +233,9 @@ Public Class FRRole
         ' The timestamp and flag change are applied before the uniqueness check, so a rejected
         ' save discards them together with the rest of the edit.
         mData.Field("TS") = Now
-        ' Clears only bit 256 and keeps every other bit. For example 260 becomes 260 And (260 Xor
+        ' Clears only the archive bit, 256, and keeps every other bit. For example 260 becomes 260 And (260 Xor
         ' 256) = 260 And 4 = 4, while 5 stays 5 And 261 = 5.
-        mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
+        mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor SAFSysFlagsEnum.SAF_SYSFLAG_ARCHIVE))
         ' A non-empty result means a unique index would be violated. The pending edit is then
         ' dropped, the object is marked unchanged, the result is stored as the error and nothing
         ' is written.

@@ -389,14 +389,14 @@ Public Class FRTaxonomy : Implements SAFTypeLibNET.ISAFObject
         ' same save.
         If IsDBNull(mData.Field("DXCode")) OrElse mData.Field("DXCode") = "" Then
             mData.Field("DXCode") = ServFunctions.SAFServFunctions.GetDXCode(mData, "")
-        ElseIf mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False) Then
+        ElseIf mSAFConnect.GetUserOption(SAFTypeLibNET.SAFUserOptionsEnum.SAF_UO_GLOBAL, "GDocument", "UpdateRegisterXML", 0, False) Then
             mData.Field("DXCode") = mData.Field("Code")
 		End If
 		' The timestamp is local time from Now(), written on every save.
 		mData.Field("TS") = Now()
-		' Clears only bit 256 of SYS_FLAGS and keeps every other bit. For example, 260 becomes 260
+		' Clears only the archive bit, 256, of SYS_FLAGS and keeps every other bit. For example, 260 becomes 260
 		' - 256 = 4, while 5 stays 5 - 0 = 5.
-		mData.Field("SYS_FLAGS") = mData.Field("SYS_FLAGS") - (mData.Field("SYS_FLAGS") And 256)
+		mData.Field("SYS_FLAGS") = mData.Field("SYS_FLAGS") - (mData.Field("SYS_FLAGS") And SAFTypeLibNET.SAFSysFlagsEnum.SAF_SYSFLAG_ARCHIVE)
 
 		Dim m As String
 		' Runs after DXCode, TS and SYS_FLAGS are filled, so the uniqueness check sees the values
