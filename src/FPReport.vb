@@ -512,9 +512,9 @@ Private mErrorDescription As String=""
 
  Private mParent As ISAFObject
 
- Private Property ISAFObject_parent() As ISAFObject Implements ISAFObject.Parent
+ Private Property ISAFObject_Parent() As ISAFObject Implements ISAFObject.Parent
    Get
-     ISAFObject_parent = mParent
+     ISAFObject_Parent = mParent
    End Get
    Set(ByVal vData As ISAFObject)
      mParent = vData

@@ -769,10 +769,10 @@ Public Class FPReportCustomRow
     End Property
 
     'PROPERTIES
-    Private Property ISAFOBject_Field(ByVal pIndex As String) As Object Implements ISAFObject.Field
+    Private Property ISAFObject_Field(ByVal pIndex As String) As Object Implements ISAFObject.Field
         Get
             ' The getter does not split dotted names. It passes the full name to mData.Field.
-            ISAFOBject_Field = mData.Field(pIndex)
+            ISAFObject_Field = mData.Field(pIndex)
         End Get
         Set(ByVal value As Object)
             ' Objects other than strings are stored by reference through the property setter.
@@ -878,7 +878,7 @@ Public Class FPReportCustomRow
     End Property
 
     'atributos del objeto
-    Private Property ISAFOBject_Attributes(ByVal index As SAFTypeLibNET.ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
+    Private Property ISAFObject_Attributes(ByVal index As SAFTypeLibNET.ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
             Dim params As ISAFParams
             Select Case index
@@ -894,16 +894,16 @@ Public Class FPReportCustomRow
                     params.set_ParamsValue(New String() {"I_FPReportCustomRow_IDFPREPORTROW", "Field_1"}, "IDFPREPORTROW")
                     params.set_ParamsValue(New String() {"I_FPReportCustomRow_IDFQDESCCUSTOMROW", "Field_1"}, "IDFQDESCCUSTOMROW")
 
-                    ISAFOBject_Attributes = params
+                    ISAFObject_Attributes = params
                 Case ISAFObjectAttributeEnum.SAFErrorDescription
-                    ISAFOBject_Attributes = mErrorDescription
+                    ISAFObject_Attributes = mErrorDescription
                 ' These two answers are fixed at False and never consult mData.
                 Case ISAFObjectAttributeEnum.SAFIsGroup
-                    ISAFOBject_Attributes = False
+                    ISAFObject_Attributes = False
                 Case ISAFObjectAttributeEnum.SAFIsStatic
-                    ISAFOBject_Attributes = False
+                    ISAFObject_Attributes = False
                 Case Else
-                    ISAFOBject_Attributes = mData.Attributes(index)
+                    ISAFObject_Attributes = mData.Attributes(index)
             End Select
         End Get
         Set(ByVal value As Object)
@@ -917,9 +917,9 @@ Public Class FPReportCustomRow
         End Set
     End Property
 
-    Private Property ISAFOBject_Tag() As Object Implements ISAFObject.Tag
+    Private Property ISAFObject_Tag() As Object Implements ISAFObject.Tag
         Get
-            ISAFOBject_Tag = mData.Tag
+            ISAFObject_Tag = mData.Tag
         End Get
         Set(ByVal value As Object)
             mData.Tag = value
@@ -927,9 +927,9 @@ Public Class FPReportCustomRow
     End Property
 
     ' Property SAFConnect (System.__ComObject)
-    Private Property ISAFOBject_SAFConnect() As ISAFConnect Implements ISAFObject.SAFConnect
+    Private Property ISAFObject_SAFConnect() As ISAFConnect Implements ISAFObject.SAFConnect
         Get
-            ISAFOBject_SAFConnect = mSAFConnect
+            ISAFObject_SAFConnect = mSAFConnect
         End Get
         Set(ByVal vSAFDb As ISAFConnect)
             ' mData is created and its fields defined only on the first assignment. A later

@@ -29,7 +29,7 @@ Private mErrorDescription As String = ""
 ''' pID of 0 leaves the new set empty. Caller-supplied params are passed on unchanged, and pID is
 ''' then ignored.
 ''' </summary>
-Private Overloads Function ISAFObject_Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute
+Private Function ISAFObject_Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute
     If params Is Nothing Then
         params = mSAFConnect.Parent.newISAFParams
         If pID <> 0 Then
@@ -590,11 +590,11 @@ Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) A
                 Return params
             Case ISAFObjectAttributeEnum.attrGetCustomAttributesStructure
                 ' The result is a 1 by 3 array: table name, key column and read-only flag.
-                Dim params(0, 2) As Object
-                params(0, 0) = "FPReportCustomRow" '//Table Name
-                params(0, 1) = "IDFPREPORTROW" '//Key Column of the multiselection
-                params(0, 2) = False '//Is Read Only
-                Return params
+                Dim customRows(0, 2) As Object
+                customRows(0, 0) = "FPReportCustomRow" '//Table Name
+                customRows(0, 1) = "IDFPREPORTROW" '//Key Column of the multiselection
+                customRows(0, 2) = False '//Is Read Only
+                Return customRows
             Case ISAFObjectAttributeEnum.attrValidateError
                 Return mErrorDescription
             ' These two answers are fixed here and never reach mData.

@@ -945,7 +945,7 @@ Public Class FQDescCustomRow : Implements ISAFObject
             Return mData.Fields
         End Get
     End Property
-    Private Property SAFObject_Item(ByVal pIndex As String) As Object Implements ISAFObject.Field
+    Private Property SAFObject_Field(ByVal pIndex As String) As Object Implements ISAFObject.Field
         Get
             Return mData.Field(pIndex)
         End Get

@@ -31,7 +31,7 @@ Imports Mellaria.SAF.ServFunctions.SAFServFunctions
     ''' is built from the connection's parent, so SAFConnect must already be assigned. Because
     ''' params is ByRef, the caller gets that new set back.
     ''' </summary>
-    Private Function mDo_Execute(name As String, Optional ByRef params As ISAFParams = Nothing, Optional pID As Integer = 0) As Object Implements ISAFObject.Execute
+    Private Function ISAFObject_Execute(name As String, Optional ByRef params As ISAFParams = Nothing, Optional pID As Integer = 0) As Object Implements ISAFObject.Execute
         ''MELLARIA Standard Execute code - Do not modify----
         If params Is Nothing Then
             params = mSAFConnect.Parent.newISAFParams

@@ -208,7 +208,7 @@ Public Class FRCompanyType
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Update
-        Dim mTmp As String
+        Dim mUniqueError As String
 
         'Gestiona el valor del DXCODE
         If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
@@ -227,14 +227,14 @@ Public Class FRCompanyType
         mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor SAFSysFlagsEnum.SAF_SYSFLAG_ARCHIVE))
         ' Checked after DXCode is filled, so a generated or copied code takes part in the
         ' uniqueness test.
-        mTmp = CheckUniqueFields(mData)
-        If mTmp <> "" Then
+        mUniqueError = CheckUniqueFields(mData)
+        If mUniqueError <> "" Then
             ' On a duplicate, the pending edits are dropped, including the DXCode, TS and flag
             ' changes made above, and the engine's Update is never called.
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.SAF_ATTR_OBJ_VALID) = False
-            mErrorDescription = mTmp
-            mData.Attributes(ISAFObjectAttributeEnum.SAF_ATTR_OBJ_ERRORS) = mTmp
+            mErrorDescription = mUniqueError
+            mData.Attributes(ISAFObjectAttributeEnum.SAF_ATTR_OBJ_ERRORS) = mUniqueError
             Return False
         End If
 

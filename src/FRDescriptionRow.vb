@@ -267,7 +267,7 @@ Public Class FRDescriptionRow
         End With
 
         ' The query is set after the fields are defined and reads from the FRDESCRIPTIONROW table.
-        mData.Query = "SELECT * FROM " & "FRDESCRIPTIONROW"
+        mData.Query = "SELECT * FROM FRDESCRIPTIONROW"
     End Sub
 
 #Region " ISAFObject Implementation "
@@ -371,9 +371,9 @@ Public Class FRDescriptionRow
 
                     Dim lPoint As Integer = InStr(1, pIndex, ".")
 
-                    Dim lPath As ISAFObject = mData.Field(Left(pIndex, lPoint - 1))
+                    Dim lObject As ISAFObject = mData.Field(Left(pIndex, lPoint - 1))
 
-                    lPath.Field(Mid(pIndex, lPoint + 1)) = value
+                    lObject.Field(Mid(pIndex, lPoint + 1)) = value
                 Else
                     mData.let_Field(pIndex, value)
                 End If

@@ -55,7 +55,7 @@ Public Class FRFormula
     ''' created and returned to the caller through ByRef. A nonzero pID is stored as its "ID"
     ''' value; zero adds nothing.
     ''' </summary>
-    Private Function ExecuteProcedure(ByVal name As String, Optional ByRef pParams As Mellaria.SAF.SAFParamsTypeLib.ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Execute
+    Private Function ISAFObject_Execute(ByVal name As String, Optional ByRef pParams As Mellaria.SAF.SAFParamsTypeLib.ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Execute
         If pParams Is Nothing Then
             pParams = mSAFConnect.Parent.newISAFParams
             If pID Then SAFServFunctions.ParamsValue(pParams, "ID", "1") = pID
@@ -63,7 +63,7 @@ Public Class FRFormula
 
         Select Case name
             Case Else
-                ExecuteProcedure = mData.Execute(name, pParams)
+                ISAFObject_Execute = mData.Execute(name, pParams)
         End Select
     End Function
 
@@ -321,19 +321,19 @@ Public Class FRFormula
         ' bit. For example, with flags 6 and a flag value of 4: 6 Xor 4 = 2, and 6 And 2 = 2.
         mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor Mellaria.SAF.SAFTypeLibNET.SystemFlagsEnum.SAFFlags_OBJECTDIRECTMODIFIED))
 
-        Dim s As String
+        Dim uniqueError As String
 
         ' This runs after DXCode is filled in, so the uniqueness check sees the value that
         ' will be saved.
-        s = SAFServFunctions.CheckUniqueFields(mData)
+        uniqueError = SAFServFunctions.CheckUniqueFields(mData)
         ' On a duplicate, the pending edit is cancelled, including the TS and flag changes
         ' above. The record is kept locked, the message is stored on the data layer, and the
         ' method returns False without saving.
-        If s <> "" Then
+        If uniqueError <> "" Then
             Me.ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.SAFAttr_AllowUnlockRecord) = False
-            mErrorDescription = s
-            mData.Attributes(ISAFObjectAttributeEnum.SAFAttr_ValidateMessage) = s
+            mErrorDescription = uniqueError
+            mData.Attributes(ISAFObjectAttributeEnum.SAFAttr_ValidateMessage) = uniqueError
             ISAFObject_Update = False
             Exit Function
         Else
@@ -550,9 +550,9 @@ Public Class FRFormula
     ''' data layer is created and its fields defined only on the first assignment. Later
     ''' assignments replace mSAFConnect but keep the mData built from the first connection.
     ''' </summary>
-    Private Property ISAFConnect() As Mellaria.SAF.SAFTypeLibNET.ISAFConnect Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.SAFConnect
+    Private Property ISAFObject_SAFConnect() As Mellaria.SAF.SAFTypeLibNET.ISAFConnect Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.SAFConnect
         Get
-            ISAFConnect = mSAFConnect
+            ISAFObject_SAFConnect = mSAFConnect
         End Get
         Set(ByVal Value As Mellaria.SAF.SAFTypeLibNET.ISAFConnect)
             mSAFConnect = Value

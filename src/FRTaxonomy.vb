@@ -398,18 +398,18 @@ Public Class FRTaxonomy : Implements SAFTypeLibNET.ISAFObject
 		' - 256 = 4, while 5 stays 5 - 0 = 5.
 		mData.Field("SYS_FLAGS") = mData.Field("SYS_FLAGS") - (mData.Field("SYS_FLAGS") And SAFTypeLibNET.SAFSysFlagsEnum.SAF_SYSFLAG_ARCHIVE)
 
-		Dim m As String
+		Dim uniqueError As String
 		' Runs after DXCode, TS and SYS_FLAGS are filled, so the uniqueness check sees the values
 		' that would actually be written. DXCODE and CODE both carry unique indexes.
-		m = ServFunctions.SAFServFunctions.CheckUniqueFields(mData)
-		If m <> "" Then
+		uniqueError = ServFunctions.SAFServFunctions.CheckUniqueFields(mData)
+		If uniqueError <> "" Then
 			' On a uniqueness failure the pending edit is cancelled, the dirty flag is cleared,
 			' and the message is stored on the inner data object. Nothing is written and False is
 			' returned.
 			ISAFObject_CancelUpdate()
 			mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sysIsDirty) = False
-			mErrorDescription = m
-			mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sysErrorDescription) = m
+			mErrorDescription = uniqueError
+			mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sysErrorDescription) = uniqueError
 			Return False
 		End If
 		ISAFObject_Update = mData.Update

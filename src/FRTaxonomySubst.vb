@@ -15,7 +15,7 @@ Private mErrorDescription As String = ""
 ''' Every name is forwarded to mData unchanged. When params is omitted, a fresh set is built from
 ''' the connection's parent and returned through ByRef.
 ''' </summary>
-Private Function ExecuteItf(name As String, Optional ByRef params As Params.ISAFParams = Nothing, Optional pID As Integer = 0) As Object Implements SAFLib.ISAFObject.Execute
+Private Function ISAFObject_Execute(name As String, Optional ByRef params As Params.ISAFParams = Nothing, Optional pID As Integer = 0) As Object Implements SAFLib.ISAFObject.Execute
     If params Is Nothing Then
         params = mSAFConnect.Parent.newISAFParams
         ' A pID of 0 means no ID is added, so 0 cannot be passed as a record ID this way.
@@ -25,7 +25,7 @@ Private Function ExecuteItf(name As String, Optional ByRef params As Params.ISAF
     End If
     Select Case name
     Case Else
-         ExecuteItf = mData.Execute(name, params)
+         ISAFObject_Execute = mData.Execute(name, params)
     End Select
 End Function
 
