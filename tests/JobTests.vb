@@ -15,7 +15,7 @@ Public Class JobTests
     Private Const ErrorText As ISAFObjectAttributeEnum = ISAFObjectAttributeEnum.OAErrorDescription
 
     <Fact>
-    Public Sub Job1_AllObjectsBuildTheirTablesAndIndexes()
+    Public Sub AllObjectsBuildTheirTablesAndIndexes()
         Using server As SAFServer = NewServer()
             For Each progId As String In ProgIds
                 Dim obj As ISAFObject = server.CreateObject(progId)
@@ -36,7 +36,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job2_RecordsAreAddedEditedCancelledAndDeleted()
+    Public Sub RecordsAreAddedEditedCancelledAndDeleted()
         Using server As SAFServer = NewServer()
             Dim types As ISAFObject = Open(server, "FRCompanyType_NET.FRCompanyType")
             Assert.True(types.BOF AndAlso types.EOF)
@@ -74,7 +74,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job3_DottedWriteSavesTheLinkedRecordWithTheRow()
+    Public Sub DottedWriteSavesTheLinkedRecordWithTheRow()
         Using server As SAFServer = NewServer()
             Dim roles As ISAFObject = Open(server, "FRRole_NET.FRRole")
             Assert.True(Add(roles, "CODE", "R1", "NAME", "Old name"))
@@ -89,7 +89,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job4_AnEmptyCodeIsRefusedWithTheTranslatedTexts()
+    Public Sub AnEmptyCodeIsRefusedWithTheTranslatedTexts()
         Using server As SAFServer = NewServer()
             For Each progId As String In {"FRCompanyType_NET.FRCompanyType", "FRDescription_NET.FRDescription", "FRFormula_NET.FRFormula", "FRRole_NET.FRRole", "FRTaxonomy_NET.FRTaxonomy"}
                 Dim obj As ISAFObject = Open(server, progId)
@@ -103,7 +103,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job5_SavingStampsTheRowAndRefusesADuplicateCode()
+    Public Sub SavingStampsTheRowAndRefusesADuplicateCode()
         Using server As SAFServer = NewServer()
             For Each progId As String In {"FRCompanyType_NET.FRCompanyType", "FRFormula_NET.FRFormula", "FRRole_NET.FRRole", "FRTaxonomy_NET.FRTaxonomy", "FRDescription_NET.FRDescription"}
                 Dim obj As ISAFObject = Open(server, progId)
@@ -124,7 +124,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job6_ACertifiedReportCannotBeDeleted()
+    Public Sub ACertifiedReportCannotBeDeleted()
         Using server As SAFServer = NewServer()
             Dim reports As ISAFObject = OpenReports(server)
             Assert.True(AddReport(reports, certified:=True))
@@ -140,7 +140,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job7_SavingAReportRoundsItsRowValues()
+    Public Sub SavingAReportRoundsItsRowValues()
         Using server As SAFServer = NewServer()
             Dim reports As ISAFObject = OpenReports(server)
             Dim rows As ISAFObject = server.CreateObject("FPReportRow_NET.FPReportRow")
@@ -168,7 +168,7 @@ Public Class JobTests
     <InlineData(0, "Update_View", False)>
     <InlineData(41418, "Update_View", False)>
     <InlineData(41000, "Update_Table", False)>
-    Public Sub Job8_TheEndPeriodRepairRunsOnlyForAnOldStructureAndUpdateView(ByVal version As Integer, ByVal action As String, ByVal repaired As Boolean)
+    Public Sub TheEndPeriodRepairRunsOnlyForAnOldStructureAndUpdateView(ByVal version As Integer, ByVal action As String, ByVal repaired As Boolean)
         Using server As SAFServer = NewServer()
             Dim reports As ISAFObject = OpenReports(server)
             Assert.True(AddReport(reports, certified:=False))
@@ -183,7 +183,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job9_RowsOpenInSortOrderAndMoveOnePlace()
+    Public Sub RowsOpenInSortOrderAndMoveOnePlace()
         Using server As SAFServer = NewServer()
             Dim rows As ISAFObject = Open(server, "FRDescriptionRow_NET.FRDescriptionRow")
             For Each sortNo As Integer In {20, 10, 30}
@@ -207,7 +207,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job10_ExecuteHandsOnThePIDAndPassesUnknownActionsOn()
+    Public Sub ExecuteHandsOnThePIDAndPassesUnknownActionsOn()
         Using server As SAFServer = NewServer()
             For Each progId As String In ProgIds
                 Dim obj As ISAFObject = server.CreateObject(progId)
