@@ -851,9 +851,9 @@ Public Class FPReportCustomRow
     ''' </summary>
     Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
         Get
-            Dim lisData As Boolean
-            lisData = mData.IsValid
-            If Not lisData Then
+            Dim lIsValid As Boolean
+            lIsValid = mData.IsValid
+            If Not lIsValid Then
                 mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
                 IsValid = False
                 Exit Property
@@ -864,7 +864,7 @@ Public Class FPReportCustomRow
                 IsValid = True
                 Exit Property
             End If
-            IsValid = lisData
+            IsValid = lIsValid
         End Get
     End Property
 
