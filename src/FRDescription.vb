@@ -349,9 +349,9 @@ Public Class FRDescription
 		End If
 		' The timestamp is set on every save, including saves where no other field changed.
 		mData.Field("TS") = Now
-		' Clears only the archive bit, &H100, of SYS_FLAGS and keeps every other bit. If the bit is set, &H105
-		' Xor &H100 = &H005, and &H105 And &H005 = &H005. If it is already clear, &H005 Xor &H100
-		' = &H105, and &H005 And &H105 = &H005, so the value is unchanged.
+		' Clears only the archive bit, &H100, of SYS_FLAGS and keeps every other bit. If the bit is
+		' set, &H105 Xor &H100 = &H005, and &H105 And &H005 = &H005. If it is already clear, &H005
+		' Xor &H100 = &H105, and &H005 And &H105 = &H005, so the value is unchanged.
 		mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor SAFTypeLibNET.SAFSysFlagsEnum.SAF_SYSFLAG_ARCHIVE))
 		Return mData.Update
 	End Function

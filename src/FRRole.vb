@@ -233,8 +233,8 @@ Public Class FRRole
         ' The timestamp and flag change are applied before the uniqueness check, so a rejected
         ' save discards them together with the rest of the edit.
         mData.Field("TS") = Now
-        ' Clears only the archive bit, 256, and keeps every other bit. For example 260 becomes 260 And (260 Xor
-        ' 256) = 260 And 4 = 4, while 5 stays 5 And 261 = 5.
+        ' Clears only the archive bit, 256, and keeps every other bit. For example 260 becomes
+        ' 260 And (260 Xor 256) = 260 And 4 = 4, while 5 stays 5 And 261 = 5.
         mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) And (CInt(mData.Field("SYS_FLAGS")) Xor SAFSysFlagsEnum.SAF_SYSFLAG_ARCHIVE))
         ' A non-empty result means a unique index would be violated. The pending edit is then
         ' dropped, the object is marked unchanged, the result is stored as the error and nothing

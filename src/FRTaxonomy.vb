@@ -394,8 +394,8 @@ Public Class FRTaxonomy : Implements SAFTypeLibNET.ISAFObject
 		End If
 		' The timestamp is local time from Now(), written on every save.
 		mData.Field("TS") = Now()
-		' Clears only the archive bit, 256, of SYS_FLAGS and keeps every other bit. For example, 260 becomes 260
-		' - 256 = 4, while 5 stays 5 - 0 = 5.
+		' Clears only the archive bit, 256, of SYS_FLAGS and keeps every other bit. For example,
+		' 260 becomes 260 - 256 = 4, while 5 stays 5 - 0 = 5.
 		mData.Field("SYS_FLAGS") = mData.Field("SYS_FLAGS") - (mData.Field("SYS_FLAGS") And SAFTypeLibNET.SAFSysFlagsEnum.SAF_SYSFLAG_ARCHIVE)
 
 		Dim uniqueError As String
